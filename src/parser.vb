@@ -400,17 +400,17 @@ Public Class Parser
         Dim strtype As String = ""
         Dim strcode As String = ""
         Dim j As Integer
-        ' Elements 1 and 2 are skipped. Element 3 starts the list as it stands. Only codes from
-        ' element 4 on are looked up and registered in the check's code list.
+        ' Elements 1 and 2 are skipped. Element 3 starts the list as it stands. Every code from
+        ' element 3 on is looked up and registered in the check's code list.
         For j = 0 To SegmentArray.Length - 1
             If j > 2 Then
                 If strMOAReasoncodes = "" Then
                     strMOAReasoncodes = SegmentArray(j)
                 Else
                     strMOAReasoncodes &= "," & GetValue((SegmentArray), j)
-                    Call getCASSetup(SegmentArray(j), strtype, strcode)
-                    Call addClaimAdjustmentCodesInCheck(SegmentArray(j), strtype)
                 End If
+                Call getCASSetup(SegmentArray(j), strtype, strcode)
+                Call addClaimAdjustmentCodesInCheck(SegmentArray(j), strtype)
             End If
         Next j
         ' MOAInfo is overwritten only when at least one remark code was found.
@@ -472,7 +472,16 @@ Public Class Parser
         Return True
     End Function
 
+    ''' <summary>
+    ''' pstrDesc gets the description that groupcodes.csv gives for the code, or "" for a code the
+    ''' file lacks. The file holds no map type, so pstrMapType is left as the caller passed it.
+    ''' </summary>
     Private Function getCASSetup(ByVal pstrCode As String, ByRef pstrDesc As String, ByRef pstrMapType As String)
+        If mgroupCodesCSV.ContainsKey(pstrCode) Then
+            pstrDesc = mgroupCodesCSV(pstrCode)
+        Else
+            pstrDesc = ""
+        End If
     End Function
 
     ''' <summary>
