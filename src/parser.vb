@@ -1452,9 +1452,9 @@ Public Class Parser
     End Sub
 
     ''' <summary>
-    ''' Builds a list such as "CO 45, PR 1" from the line's adjustments. pdecgrpamt ends up with the
-    ''' last adjustment's amount, not the sum, so for CO 45 100 and PR 1 20 it is 20. The text is
-    ''' appended to what the caller passes in.
+    ''' Builds a list such as "CO 45, PR 1" from the line's adjustments. Each adjustment's amount is
+    ''' added to pdecgrpamt, so for CO 45 100 and PR 1 20 it grows by 120. The text is appended to
+    ''' what the caller passes in; with no adjustments both are left as passed.
     ''' </summary>
     Public Sub getFirstGrpCode(ByVal pstrClaimSno As Integer, ByVal pstrcheckNo As String, ByVal pintLineItemSno As Integer, ByRef pstrgrpcode As String, ByRef pdecgrpamt As Decimal, ByRef LineGrpList As List(Of Adjustments))
 
@@ -1464,17 +1464,16 @@ Public Class Parser
         If lineAdjustments.Count > 0 Then
             For Each LineAdjustment As Adjustments In lineAdjustments
                 pstrgrpcode &= LineAdjustment.GroupCode & " " & LineAdjustment.GroupReasonCode & ", "
-                pdecgrpamt = LineAdjustment.Amount
+                pdecgrpamt += LineAdjustment.Amount
                 ' These lists keep growing across calls until ResetGroupList is called.
                 GroupCode.Add(LineAdjustment.GroupCode)
                 GroupReasonCode.Add(LineAdjustment.GroupReasonCode)
                 GroupAmount.Add(CStr(LineAdjustment.Amount))
             Next
+            ' A marker is appended so that the final ", " can be removed with one Replace.
+            pstrgrpcode &= "!@#"
+            pstrgrpcode = pstrgrpcode.Replace(", !@#", "")
         End If
-        ' A marker is appended so that the final ", " can be removed with one Replace. With no
-        ' adjustments the result is the marker itself.
-        pstrgrpcode &= "!@#"
-        pstrgrpcode = pstrgrpcode.Replace(", !@#", "")
         strgrpCode = pstrgrpcode
     End Sub
 
