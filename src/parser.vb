@@ -144,10 +144,10 @@ Public Class Parser
                     Apputilities.WriteToLogFile(1, "Lines Parsed " & mlngLineCounterParsed, mstrEDI835File)
                 End If
                 Dim strLineContent As String = GetNextLine(reader)
-                ' Carriage returns inside a segment are removed. Trim in GetNextLine has already
-                ' removed breaks at the ends.
+                ' Carriage returns and line feeds inside a segment are removed. Trim in GetNextLine
+                ' has already removed breaks at the ends.
                 strLineContent = Replace(strLineContent, vbCr, "")
-                strLineContent = Replace(strLineContent, vbCr, "")
+                strLineContent = Replace(strLineContent, vbLf, "")
                 ' An empty segment becomes "999" so that Substring(0, 3) has three characters to
                 ' read. "999" matches no Case, so the segment is skipped.
                 If strLineContent = "" Then

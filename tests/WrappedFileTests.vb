@@ -1,0 +1,27 @@
+Public Class WrappedFileTests
+    <Fact>
+    Public Sub FileWrappedAtFixedWidthParsesAsUnwrapped()
+        ' A width of 40 breaks the ISA, the payee's N1, the patient's name and an SVC amount.
+        Dim strFlat As String = Text835(Payment1).Replace(vbLf, "")
+        Dim strWrapped As String = ""
+        For i As Integer = 0 To strFlat.Length - 1 Step 40
+            strWrapped &= strFlat.Substring(i, Math.Min(40, strFlat.Length - i)) & vbLf
+        Next
+        Dim unwrapped As Parser = Parse835(Payment1)
+        Dim wrapped As Parser = ParseText(strWrapped)
+        AssertSameRecords(unwrapped.GetEDIChecks(), wrapped.GetEDIChecks())
+        AssertSameRecords(unwrapped.GetEDIClaims(), wrapped.GetEDIClaims())
+        AssertSameRecords(unwrapped.GetEDILineItems(), wrapped.GetEDILineItems())
+    End Sub
+
+    Private Sub AssertSameRecords(Of T)(ByVal expected As List(Of T), ByVal actual As List(Of T))
+        Assert.Equal(expected.Count, actual.Count)
+        For i As Integer = 0 To expected.Count - 1
+            For Each prop As Reflection.PropertyInfo In GetType(T).GetProperties()
+                If prop.Name <> "FileName" Then
+                    Assert.Equal(prop.GetValue(expected(i)), prop.GetValue(actual(i)))
+                End If
+            Next
+        Next
+    End Sub
+End Class
