@@ -1292,8 +1292,8 @@ Public Class Parser
         Return strgrpCode
     End Function
     ''' <summary>
-    ''' strgrpCode is set to "" before each line, so the group columns of the line's own row are
-    ''' written blank.
+    ''' The group columns of a line's own row show its first adjustment, such as "CO 45" and its
+    ''' amount, and stay blank for a line without adjustments.
     ''' </summary>
     Public Sub WriteClaimLineItemDetails(ByVal pclaims As List(Of LineItems), ByVal doc As Document, ByVal writer As PdfWriter)
         Dim decGrpAmt As Decimal
@@ -1377,6 +1377,11 @@ Public Class Parser
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             strgrpCode = ""
+            Dim lineAdjustments As List(Of Adjustments) = GetClaimsGetLineItemsWhereClaimSnoCheckNoLineItemSno(ediLineItemAdjustments, claimlineitem.ClaimSno, claimlineitem.CheckNo, claimlineitem.LineItemSno)
+            If lineAdjustments.Count > 0 Then
+                strgrpCode = lineAdjustments(0).GroupCode & " " & lineAdjustments(0).GroupReasonCode
+                decGrpAmt = lineAdjustments(0).Amount
+            End If
             If Not strgrpCode = "" Then
                 cell = New PdfPCell(New Phrase(strgrpCode, fontcell))
                 cell.HorizontalAlignment = 1
@@ -1499,9 +1504,9 @@ Public Class Parser
         Dim decGrpAmt As Decimal
         Dim intCnt As Integer
         Dim lineAdjustments As List(Of Adjustments) = GetClaimsGetLineItemsWhereClaimSnoCheckNoLineItemSno(ediLineItemAdjustments, pstrClaimSno, pstrcheckNo, pintLineItemSno)
-        ' Runs only when a line has more than one adjustment. The first adjustment adds no row
-        ' here. Each later one adds a full ten-cell row: seven blanks, the code such as "CO 45",
-        ' its amount, and a blank paid cell.
+        ' Runs only when a line has more than one adjustment. The first adjustment is shown on the
+        ' line's own row. Each later one adds a full ten-cell row: seven blanks, the code such as
+        ' "CO 45", its amount, and a blank paid cell.
         If lineAdjustments.Count > 1 Then
             For Each LineAdjustment As Adjustments In lineAdjustments
                 If intCnt > 0 Then
