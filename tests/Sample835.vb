@@ -35,4 +35,16 @@ Module Sample835
     Public Function Parse835(ByVal ParamArray segments As String()) As Parser
         Return ParseText(Text835(segments))
     End Function
+
+    ' Compares every property of the records but the file name.
+    Public Sub AssertSameRecords(Of T)(ByVal expected As List(Of T), ByVal actual As List(Of T))
+        Assert.Equal(expected.Count, actual.Count)
+        For i As Integer = 0 To expected.Count - 1
+            For Each prop As Reflection.PropertyInfo In GetType(T).GetProperties()
+                If prop.Name <> "FileName" Then
+                    Assert.Equal(prop.GetValue(expected(i)), prop.GetValue(actual(i)))
+                End If
+            Next
+        Next
+    End Sub
 End Module

@@ -13,15 +13,4 @@ Public Class WrappedFileTests
         AssertSameRecords(unwrapped.GetEDIClaims(), wrapped.GetEDIClaims())
         AssertSameRecords(unwrapped.GetEDILineItems(), wrapped.GetEDILineItems())
     End Sub
-
-    Private Sub AssertSameRecords(Of T)(ByVal expected As List(Of T), ByVal actual As List(Of T))
-        Assert.Equal(expected.Count, actual.Count)
-        For i As Integer = 0 To expected.Count - 1
-            For Each prop As Reflection.PropertyInfo In GetType(T).GetProperties()
-                If prop.Name <> "FileName" Then
-                    Assert.Equal(prop.GetValue(expected(i)), prop.GetValue(actual(i)))
-                End If
-            Next
-        Next
-    End Sub
 End Class
