@@ -289,7 +289,7 @@ Public Class Parser
                 End If
                 ' The guard keeps a DTM that comes between CLP and the claim's first SVC from
                 ' touching a line item. mintLineItemSno is 0 at that point, and CurrentLineItem
-                ' may still be the previous claim's line.
+                ' is the claim's line that is in no list.
                 If mintLineItemSno > 0 Then
                     CurrentLineItem.FromVisitDate = SegmentArray(2)
                     CurrentLineItem.ToVisitDate = SegmentArray(2)
@@ -485,8 +485,8 @@ Public Class Parser
     End Function
 
     ''' <summary>
-    ''' All amounts go to CurrentLineItem. CLP does not reset CurrentLineItem, so a CAS that comes
-    ''' before the claim's first SVC is applied to whatever line was created last.
+    ''' All line amounts go to CurrentLineItem. CLP gives each claim a new CurrentLineItem that is
+    ''' in no list, so a CAS that comes before the claim's first SVC adds only to the claim.
     ''' </summary>
     Private Function ReadCASInfo(ByVal pstrLineContent As String) As Boolean
         Dim iPos, intUnitAmt As Integer
@@ -712,6 +712,9 @@ Public Class Parser
         mClaimAdjustCodes = New Dictionary(Of String, String)
         CurrentClaim = New Claims()
         ediClaims.Add(CurrentClaim)
+        ' A claim-level CAS comes before the claim's first SVC. Its line amounts go to this line,
+        ' which is in no list, and its adjustments get line serial 0.
+        CurrentLineItem = New LineItems()
         CurrentClaim.InsOrder = 0
         CurrentClaim.AdjustmentAmt = 0
         CurrentClaim.AllowedAmt = 0

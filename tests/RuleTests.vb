@@ -45,6 +45,14 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ClaimLevelCasAddsToTheClaimAndToNoLine()
+        Dim ediParser As Parser = Parse835("BPR*I*0*C*CHK", "TRN*1*CHK001", "CLP*A1*1*100*0", "CAS*PR*1*10",
+                                           "SVC*HC:99213*100*0", "CLP*A2*1*50*0", "CAS*PR*1*7", "SVC*HC:99214*50*0")
+        Assert.Equal({10D, 7D}, ediParser.GetEDIClaims().Select(Function(c) c.DeductibleAmt))
+        Assert.Equal({0D, 0D}, ediParser.GetEDILineItems().Select(Function(l) l.DeductibleAmt))
+    End Sub
+
+    <Fact>
     Public Sub AmtSetsInterestAndAddsAllowedAmounts()
         Dim ediParser As Parser = Parse835("BPR*I*0*C*CHK", "TRN*1*CHK001", "CLP*A1*1*100*0", "AMT*I*4",
                                            "SVC*HC:99213*60*0", "AMT*B6*50", "SVC*HC:99214*40*0", "AMT*B6*30")
