@@ -21,6 +21,8 @@ Public Class Checks
     Public Property SuppCode As String
     Public Property ProviderIDNoQual As String
     Public Property ProviderIDNoValue As String
+    Public Property ProviderAccountNoQual As String
+    Public Property ProviderAccountNoValue As String
     Public Property CheckDate As String
     Public Property PayerName As String
     Public Property PayerAddress1 As String

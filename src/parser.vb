@@ -117,6 +117,7 @@ Public Class Parser
                 MsgBox("Malformed Text")
             End Try
         End While
+        csvParser.Close()
     End Sub
 
 
@@ -625,7 +626,7 @@ Public Class Parser
         If intElements > 5 Then
             If SegmentArray(5) <> "" And SegmentArray(5) <> "0" Then
                 CurrentLineItem.Units = Convert.ToDecimal(SegmentArray(5))
-            ElseIf SegmentArray(5) = "0" Then
+            Else
                 CurrentLineItem.Units = 1
             End If
         Else
@@ -790,14 +791,15 @@ Public Class Parser
         CurrentCheck.PaymentMethodCode = GetValue((SegmentArray), 4)
         CurrentCheck.PaymentFormatCode = GetValue((SegmentArray), 5)
         CurrentCheck.PayerIDNoQual = GetValue((SegmentArray), 6)
+        CurrentCheck.PayerIDNoValue = GetValue((SegmentArray), 7)
         CurrentCheck.PayerAccountNoQual = GetValue((SegmentArray), 8)
         CurrentCheck.PayerAccountNoValue = GetValue((SegmentArray), 9)
         CurrentCheck.CompanyIdentifier = GetValue((SegmentArray), 10)
         CurrentCheck.SuppCode = GetValue((SegmentArray), 11)
         CurrentCheck.ProviderIDNoQual = GetValue((SegmentArray), 12)
         CurrentCheck.ProviderIDNoValue = GetValue((SegmentArray), 13)
-        CurrentCheck.PayerIDNoQual = GetValue((SegmentArray), 14)
-        CurrentCheck.PayerIDNoValue = GetValue((SegmentArray), 15)
+        CurrentCheck.ProviderAccountNoQual = GetValue((SegmentArray), 14)
+        CurrentCheck.ProviderAccountNoValue = GetValue((SegmentArray), 15)
         CurrentCheck.CheckDate = GetValue((SegmentArray), 16)
         Return True
     End Function
