@@ -991,45 +991,45 @@ Public Class Parser
         doc.Add(New Paragraph("Payer Payment Summary "))
         doc.Add(New Paragraph(" "))
         cell = New PdfPCell(New Phrase("Payer Name", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(mycheck.PayerName, fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Payee Name", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(mycheck.PayeeName, fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Payee NPI", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(mycheck.PayeeNPI, fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Check Date", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(GetDateValue(mycheck.CheckDate), fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Check No", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(mycheck.CheckNo, fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Check Amount", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(mycheck.CheckAmount, fontH2))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         ' Claims and lines are matched by CheckNo here, so the totals cover every claim and line
@@ -1045,17 +1045,17 @@ Public Class Parser
             strtotalclaim += 1
         Next
         cell = New PdfPCell(New Phrase("Total Claims", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(CStr(strtotalclaim), fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Total Billed Amount", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decChargeamt, "###,##0.00"), fontH2))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         Dim checkLineItems As List(Of LineItems) = GetLineItemsWhereCheckNo(ediLineItems, mycheck.CheckNo)
@@ -1069,23 +1069,23 @@ Public Class Parser
         Next
 
         cell = New PdfPCell(New Phrase("Total Allowed Amount", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decAllowedAmt, "###,##0.00"), fontH2))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Total CoIns Amount", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decCoinsAmt, "###,##0.00"), fontH2))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase("Total Deductible Amount", fontcell))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decDeductibleAmt, "###,##0.00"), fontH2))
-        cell.Border = 0
+        cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
         Dim cell1 As PdfPCell
@@ -1211,11 +1211,10 @@ Public Class Parser
             ' "###,##0.00" shows at least one integer digit, two decimals and thousands groups, so
             ' 1234.5 shows as "1,234.50" in a culture that uses a comma for grouping.
             cell = New PdfPCell(New Phrase(Format(claim.ChargeAmt, "###,##0.00"), fontcell))
-            ' 2 is right alignment in iTextSharp, where 0 is left and 1 is center.
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             claimsTable.AddCell(cell)
             cell = New PdfPCell(New Phrase(Format(claim.PaidAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             claimsTable.AddCell(cell)
             claimsTable.AddCell(New Phrase(GetDateValue(claim.FromVisitDate), fontcell))
             claimsTable.AddCell(New Phrase(GetDateValue(claim.ToVisitDate), fontcell))
@@ -1230,10 +1229,10 @@ Public Class Parser
         cell = New PdfPCell(New Phrase(" ", fontH2))
         claimsTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decChargeamt, "###,##0.00"), fontH2))
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         claimsTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decPaidAmt, "###,##0.00"), fontH2))
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         claimsTable.AddCell(cell)
         cell = New PdfPCell(New Phrase(" ", fontH2))
         claimsTable.AddCell(cell)
@@ -1328,20 +1327,20 @@ Public Class Parser
         cell.BackgroundColor = headercolor
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Billed", fontH2))
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         cell.BackgroundColor = headercolor
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Allowed", fontH2))
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         cell.BackgroundColor = headercolor
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Deduct", fontH2))
         cell.BackgroundColor = headercolor
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Coins", fontH2))
         cell.BackgroundColor = headercolor
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("GRP Code", fontH2))
         cell.BackgroundColor = headercolor
@@ -1350,7 +1349,7 @@ Public Class Parser
         cell.BackgroundColor = headercolor
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase("Paid", fontH2))
-        cell.HorizontalAlignment = 2
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         cell.BackgroundColor = headercolor
         innertable.AddCell(cell)
 
@@ -1366,19 +1365,19 @@ Public Class Parser
             innertable.AddCell(New Phrase(GetDateValue(claimlineitem.FromVisitDate), fontcell))
             innertable.AddCell(New Phrase(" " & claimlineitem.Modifier1, fontcell))
             cell = New PdfPCell(New Phrase(Format(claimlineitem.ChargeAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             cell = New PdfPCell(New Phrase(Format(claimlineitem.AllowedAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             cell = New PdfPCell(New Phrase(Format(claimlineitem.DeductibleAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             cell = New PdfPCell(New Phrase(Format(claimlineitem.CoinsAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             strgrpCode = ""
@@ -1389,11 +1388,11 @@ Public Class Parser
             End If
             If Not strgrpCode = "" Then
                 cell = New PdfPCell(New Phrase(strgrpCode, fontcell))
-                cell.HorizontalAlignment = 1
+                cell.HorizontalAlignment = Element.ALIGN_CENTER
                 cell.Border = Rectangle.NO_BORDER
                 innertable.AddCell(cell)
                 cell = New PdfPCell(New Phrase(Format(decGrpAmt, "###,##0.00"), fontcell))
-                cell.HorizontalAlignment = 2
+                cell.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell.Border = Rectangle.NO_BORDER
                 innertable.AddCell(cell)
                 decFirstGrpCode += decGrpAmt
@@ -1402,7 +1401,7 @@ Public Class Parser
                 innertable.AddCell(New Phrase(" ", fontcell))
             End If
             cell = New PdfPCell(New Phrase(Format(claimlineitem.PaidAmt, "###,##0.00"), fontcell))
-            cell.HorizontalAlignment = 2
+            cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
             ' decFirstGrpCode is passed ByRef and collects the group amounts shown in the GRP Amt
@@ -1415,42 +1414,41 @@ Public Class Parser
             declineDeduct += claimlineitem.DeductibleAmt
         Next
         cell = New PdfPCell(New Phrase("Total", fontH2))
-        ' 15 is all four borders: top 1, bottom 2, left 4 and right 8.
-        cell.Border = 15
+        cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(" ", fontH2))
-        cell.Border = 15
+        cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(" ", fontH2))
-        cell.Border = 15
+        cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(declineamt, "###,##0.00"), fontH2))
-        cell.Border = 15
-        cell.HorizontalAlignment = 2
+        cell.Border = Rectangle.BOX
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
 
         cell = New PdfPCell(New Phrase(Format(declineallowedamt, "###,##0.00"), fontH2))
-        cell.Border = 15
-        cell.HorizontalAlignment = 2
+        cell.Border = Rectangle.BOX
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(declineDeduct, "###,##0.00"), fontH2))
-        cell.Border = 15
-        cell.HorizontalAlignment = 2
+        cell.Border = Rectangle.BOX
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(declineCoinsAmt, "###,##0.00"), fontH2))
-        cell.Border = 15
-        cell.HorizontalAlignment = 2
+        cell.Border = Rectangle.BOX
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(" ", fontH2))
-        cell.Border = 15
+        cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decFirstGrpCode, "###,##0.00"), fontH2))
-        cell.Border = 15
-        cell.HorizontalAlignment = 2
+        cell.Border = Rectangle.BOX
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
         cell = New PdfPCell(New Phrase(Format(decLineBalance, "###,##0.00"), fontH2))
-        cell.HorizontalAlignment = 2
-        cell.Border = 15
+        cell.HorizontalAlignment = Element.ALIGN_RIGHT
+        cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
 
         Dim cell1 As PdfPCell
@@ -1526,11 +1524,11 @@ Public Class Parser
                     decGrpAmt = LineAdjustment.Amount
                     pdecgrpamt += LineAdjustment.Amount
                     cell = New PdfPCell(New Phrase(strgrpcd, fontcell))
-                    cell.HorizontalAlignment = 1
+                    cell.HorizontalAlignment = Element.ALIGN_CENTER
                     cell.Border = Rectangle.NO_BORDER
                     innertable.AddCell(cell)
                     cell = New PdfPCell(New Phrase(Format(decGrpAmt, "###,##0.00"), fontcell))
-                    cell.HorizontalAlignment = 2
+                    cell.HorizontalAlignment = Element.ALIGN_RIGHT
                     cell.Border = Rectangle.NO_BORDER
                     innertable.AddCell(cell)
                     innertable.AddCell(New Phrase("", fontcell))
