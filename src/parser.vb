@@ -398,8 +398,8 @@ Public Class Parser
         Dim SegmentArray() As String
         Dim strMOAReasoncodes As String = ""
         SegmentArray = Split(pstrLineContent, mstrDelimiter)
-        Dim strtype As String = ""
-        Dim strcode As String = ""
+        Dim strDesc As String = ""
+        Dim strMapType As String = ""
         Dim j As Integer
         ' Elements 1 and 2 are skipped. Element 3 starts the list as it stands. Every code from
         ' element 3 on is looked up and registered in the check's code list.
@@ -410,8 +410,8 @@ Public Class Parser
                 Else
                     strMOAReasoncodes &= "," & GetValue((SegmentArray), j)
                 End If
-                Call getCASSetup(SegmentArray(j), strtype, strcode)
-                Call addClaimAdjustmentCodesInCheck(SegmentArray(j), strtype)
+                Call getCASSetup(SegmentArray(j), strDesc, strMapType)
+                Call addClaimAdjustmentCodesInCheck(SegmentArray(j), strDesc)
             End If
         Next j
         ' MOAInfo is overwritten only when at least one remark code was found.
@@ -425,7 +425,7 @@ Public Class Parser
         Dim lqreasoncode As LQRemarkCodes
         Dim SegmentArray() As String
         Dim strErrorCode As String
-        Dim strMOAReasoncodes As String = ""
+        Dim strErrorDesc As String = ""
         SegmentArray = Split(pstrLineContent, mstrDelimiter)
         Dim strMapType As String = ""
         Select Case UCase(SegmentArray(1))
@@ -434,17 +434,17 @@ Public Class Parser
             Case "HE"
                 strErrorCode = GetValue((SegmentArray), 2)
                 If Trim(strErrorCode) <> "" Then
-                    Call getCASSetup(strErrorCode, strMOAReasoncodes, strMapType)
-                    Call addClaimAdjustmentCodesInCheck(strErrorCode, strMOAReasoncodes)
+                    Call getCASSetup(strErrorCode, strErrorDesc, strMapType)
+                    Call addClaimAdjustmentCodesInCheck(strErrorCode, strErrorDesc)
                     If Len(CurrentLineItem.RejectionCodes) > 0 Then
                         CurrentLineItem.RejectionCodes &= "," & strErrorCode
                     Else
                         CurrentLineItem.RejectionCodes = strErrorCode
                     End If
                     If Len(CurrentLineItem.RejectionDesc) > 0 Then
-                        CurrentLineItem.RejectionDesc &= "," & strMOAReasoncodes
+                        CurrentLineItem.RejectionDesc &= "," & strErrorDesc
                     Else
-                        CurrentLineItem.RejectionDesc = strMOAReasoncodes
+                        CurrentLineItem.RejectionDesc = strErrorDesc
                     End If
 
                     lqreasoncode = New LQRemarkCodes
@@ -1037,17 +1037,16 @@ Public Class Parser
         Dim checkClaims As List(Of Claims) = GetClaimsWhereCheckNo(ediClaims, mycheck.CheckNo)
         Dim decChargeamt As Decimal = 0
         Dim decPaidAmt As Decimal = 0
-        ' Despite the name, this holds the number of claims.
-        Dim strtotalclaim As Integer = 0
+        Dim intTotalClaims As Integer = 0
         For Each claim As Claims In checkClaims
             decChargeamt += claim.ChargeAmt
             decPaidAmt += claim.PaidAmt
-            strtotalclaim += 1
+            intTotalClaims += 1
         Next
         cell = New PdfPCell(New Phrase("Total Claims", fontcell))
         cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
-        cell = New PdfPCell(New Phrase(CStr(strtotalclaim), fontcell))
+        cell = New PdfPCell(New Phrase(CStr(intTotalClaims), fontcell))
         cell.Border = Rectangle.NO_BORDER
         headerTable.AddCell(cell)
 
@@ -1359,7 +1358,7 @@ Public Class Parser
         Dim declineCoinsAmt As Decimal = 0
         Dim declineDeduct As Decimal = 0
         Dim decLineBalance As Decimal = 0
-        Dim decFirstGrpCode As Decimal = 0
+        Dim decTotalGrpAmt As Decimal = 0
         For Each claimlineitem As LineItems In pclaims
             innertable.AddCell(New Phrase(claimlineitem.CPTCode, fontcell))
             innertable.AddCell(New Phrase(GetDateValue(claimlineitem.FromVisitDate), fontcell))
@@ -1395,7 +1394,7 @@ Public Class Parser
                 cell.HorizontalAlignment = Element.ALIGN_RIGHT
                 cell.Border = Rectangle.NO_BORDER
                 innertable.AddCell(cell)
-                decFirstGrpCode += decGrpAmt
+                decTotalGrpAmt += decGrpAmt
             Else
                 innertable.AddCell(New Phrase(" ", fontcell))
                 innertable.AddCell(New Phrase(" ", fontcell))
@@ -1404,9 +1403,9 @@ Public Class Parser
             cell.HorizontalAlignment = Element.ALIGN_RIGHT
             cell.Border = Rectangle.NO_BORDER
             innertable.AddCell(cell)
-            ' decFirstGrpCode is passed ByRef and collects the group amounts shown in the GRP Amt
+            ' decTotalGrpAmt is passed ByRef and collects the group amounts shown in the GRP Amt
             ' total.
-            WriteLineItemGrpCodes(innertable, claimlineitem.ClaimSno, claimlineitem.CheckNo, claimlineitem.LineItemSno, decFirstGrpCode)
+            WriteLineItemGrpCodes(innertable, claimlineitem.ClaimSno, claimlineitem.CheckNo, claimlineitem.LineItemSno, decTotalGrpAmt)
             declineamt += claimlineitem.ChargeAmt
             decLineBalance += claimlineitem.PaidAmt
             declineallowedamt += claimlineitem.AllowedAmt
@@ -1442,7 +1441,7 @@ Public Class Parser
         cell = New PdfPCell(New Phrase(" ", fontH2))
         cell.Border = Rectangle.BOX
         innertable.AddCell(cell)
-        cell = New PdfPCell(New Phrase(Format(decFirstGrpCode, "###,##0.00"), fontH2))
+        cell = New PdfPCell(New Phrase(Format(decTotalGrpAmt, "###,##0.00"), fontH2))
         cell.Border = Rectangle.BOX
         cell.HorizontalAlignment = Element.ALIGN_RIGHT
         innertable.AddCell(cell)
