@@ -222,10 +222,7 @@ Public Class Parser
     Private Sub addClaimAdjustmentCodesInCheck(ByVal pstrCode As String, ByVal pstrdesc As String)
         If Trim(pstrCode) = "" Then Exit Sub
         If Not mcheckAdjustCodes.ContainsKey(pstrCode) Then
-            Dim key, val As String
-            key = pstrCode
-            val = pstrdesc
-            mcheckAdjustCodes.Add(key, val)
+            mcheckAdjustCodes.Add(pstrCode, pstrdesc)
         End If
     End Sub
 
@@ -477,13 +474,13 @@ Public Class Parser
     ''' pstrDesc gets the description that groupcodes.csv gives for the code, or "" for a code the
     ''' file lacks. The file holds no map type, so pstrMapType is left as the caller passed it.
     ''' </summary>
-    Private Function getCASSetup(ByVal pstrCode As String, ByRef pstrDesc As String, ByRef pstrMapType As String)
+    Private Sub getCASSetup(ByVal pstrCode As String, ByRef pstrDesc As String, ByRef pstrMapType As String)
         If mgroupCodesCSV.ContainsKey(pstrCode) Then
             pstrDesc = mgroupCodesCSV(pstrCode)
         Else
             pstrDesc = ""
         End If
-    End Function
+    End Sub
 
     ''' <summary>
     ''' All line amounts go to CurrentLineItem. CLP gives each claim a new CurrentLineItem that is
@@ -1542,10 +1539,7 @@ Public Class Parser
     ''' </summary>
     Private Function GetDateValue(ByVal pstrvalue As String) As String
         If Trim(pstrvalue) = "" Then Return ""
-        Dim strDate, strRetDate As String
-        strDate = Mid((pstrvalue), 5, 2) & "/" & Mid((pstrvalue), 7, 2) & "/" & Mid((pstrvalue), 1, 4)
-        strRetDate = strDate
-        GetDateValue = strRetDate
+        Return Mid(pstrvalue, 5, 2) & "/" & Mid(pstrvalue, 7, 2) & "/" & Mid(pstrvalue, 1, 4)
     End Function
 
     ''' <summary>
