@@ -501,7 +501,6 @@ Public Class Parser
         Dim strCode As String
         Dim strDesc As String = ""
         Dim strFType As String = ""
-        Dim pblnPatientamt As Boolean
         For i As Integer = 0 To intUnitAmt
             Call getCASSetup(SegmentArray(iPos), strDesc, strFType)
             strCode = GetValue((SegmentArray), iPos)
@@ -513,19 +512,16 @@ Public Class Parser
                 ' patient amount add up both.
                 CurrentLineItem.DeductibleAmt = CDec(GetValue((SegmentArray), iPos + 1))
                 CurrentClaim.DeductibleAmt += CurrentLineItem.DeductibleAmt
-                pblnPatientamt = True
                 CurrentLineItem.PatientAmt += CurrentLineItem.DeductibleAmt
                 CurrentClaim.PatientAmt += CurrentLineItem.DeductibleAmt
             ElseIf strCode = "2" Then
                 CurrentLineItem.CoinsAmt = CDec(GetValue((SegmentArray), iPos + 1))
                 CurrentClaim.CoinsAmt += CurrentLineItem.CoinsAmt
-                pblnPatientamt = True
                 CurrentLineItem.PatientAmt += CurrentLineItem.CoinsAmt
                 CurrentClaim.PatientAmt += CurrentLineItem.CoinsAmt
             ElseIf strCode = "3" Then
                 CurrentLineItem.CopayAmt = CDec(GetValue((SegmentArray), iPos + 1))
                 CurrentClaim.CopayAmt += CurrentLineItem.CopayAmt
-                pblnPatientamt = True
                 CurrentLineItem.PatientAmt += CurrentLineItem.CopayAmt
                 CurrentClaim.PatientAmt += CurrentLineItem.CopayAmt
             End If
